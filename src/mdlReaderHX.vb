@@ -233,7 +233,7 @@ L0:
         Exit Function
 
     End Function
-    Private Function ReturnNational(ByRef TmpData() As Byte) As String
+    Friend Function ReturnNational(ByRef TmpData() As Byte) As String
         On Error GoTo L0
         ReturnNational = ""
         ' Each test matches a two-digit code stored as UTF-16LE digits, for example "01" as 30 00
