@@ -84,7 +84,7 @@ ErrHandler:
         Dim pBuffer As Byte() = New Byte(72) {}
         Dim a As Short, i As Object
         Dim TextTemp As Object
-        Dim strImgPath As String = ""
+        Dim strImgPath As String = main_strAppPath & "photo.bmp"   'GetPersonMsgW 把相片存到这里
         Dim blnRet As Short
         blnRet = GetPersonMsgW(IDCardData(0), strImgPath)
         If blnRet = 0 Then
