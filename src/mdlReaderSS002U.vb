@@ -175,7 +175,9 @@ ErrHandler:
         End If
         Return blnRet
 ErrHandler:
-        ' Errors are cleared without any message, and whatever blnRet holds is returned.
+        ' Errors are cleared without any message, wz.txt is closed if it was opened, and whatever
+        ' blnRet holds is returned.
+        FileClose(nFile)
         Err.Clear()
         Return blnRet
     End Function
