@@ -19,15 +19,15 @@ Module mdlReaderPT
     Public Function MySub_OpenDevice_PT() As String
         On Error GoTo ErrHandler
         Dim intPortNum, intIndexFlag, intBaud As Integer
-        Dim blnRet As Integer
+        Dim intRet As Integer
         Dim strErr As String = ""
         intPortNum = main_intDivePortID
         intIndexFlag = 2                '4,透明方式;2,识别端端定;1,预留;0,由SAM决定
         intBaud = 11520
-        blnRet = OpenCardReader(intPortNum, intIndexFlag, intBaud)
+        intRet = OpenCardReader(intPortNum, intIndexFlag, intBaud)
         ' Callers get "1" on success, an empty string on an SDK failure code, and error text on an
         ' exception.
-        If blnRet = 0 Then
+        If intRet = 0 Then
             Return "1"
         Else
             Return strErr
@@ -44,10 +44,10 @@ ErrHandler:
     Public Function MySub_CloseDevice_PT() As Boolean
         On Error GoTo ErrHandler
         Dim blnRet As Boolean = False
-        Dim t1 As Integer
-        t1 = CloseCardReader()
+        Dim intRet As Integer
+        intRet = CloseCardReader()
         ' Only 0 counts as closed, and every other code returns False.
-        If t1 = 0 Then
+        If intRet = 0 Then
             Return True
         Else
             Return blnRet
@@ -63,7 +63,7 @@ ErrHandler:
     '================================================
     Public Function MySub_ReadManID_PT(ByRef p_imgPhoto As Image) As Boolean
         On Error GoTo ErrHandler
-        Dim strRet As Boolean = False
+        Dim blnRet As Boolean = False
         ' GetPersonMsgW fills one 1265-byte block. The code relies on a fixed byte layout: name
         ' 0–31, sex 32–35, nation 36–55, birth 56–75, address 76–147, ID number 148–187, issuing
         ' office 188–219, start date 220–239, end date 240–259.
@@ -79,43 +79,40 @@ ErrHandler:
         Dim GrantDept As Byte() = New Byte(32) {}
         Dim UserLifeBegin As Byte() = New Byte(20) {}
         Dim UserLifeEnd As Byte() = New Byte(20) {}
-        Dim PhotoFileName As Byte() = New Byte(4) {}
-        Dim ManagePhotoFileName As Byte() = New Byte(4) {}
-        Dim pBuffer As Byte() = New Byte(72) {}
-        Dim a As Short, i As Object
-        Dim TextTemp As Object
+        Dim i As Integer
+        Dim TextTemp As String
         Dim strImgPath As String = main_strAppPath & "photo.bmp"   'GetPersonMsgW 把相片存到这里
-        Dim blnRet As Short
-        blnRet = GetPersonMsgW(IDCardData(0), strImgPath)
-        If blnRet = 0 Then
+        Dim sRet As Short
+        sRet = GetPersonMsgW(IDCardData(0), strImgPath)
+        If sRet = 0 Then
             ' Changing a field's offset or width here requires the matching array size above to
             ' change as well.
             For i = 0 To 31
-                Name(i) = CByte(IDCardData(i))
+                Name(i) = IDCardData(i)
             Next
             For i = 0 To 3
-                Sex(i) = CByte(IDCardData(32 + i))
+                Sex(i) = IDCardData(32 + i)
             Next
             For i = 0 To 19
-                Nation(i) = CByte(IDCardData(36 + i))
+                Nation(i) = IDCardData(36 + i)
             Next
             For i = 0 To 19
-                BornDay(i) = CByte(IDCardData(56 + i))
+                BornDay(i) = IDCardData(56 + i)
             Next
             For i = 0 To 71
-                Address(i) = CByte(IDCardData(76 + i))
+                Address(i) = IDCardData(76 + i)
             Next
             For i = 0 To 39
-                IDCardNo(i) = CByte(IDCardData(148 + i))
+                IDCardNo(i) = IDCardData(148 + i)
             Next
             For i = 0 To 31
-                GrantDept(i) = CByte(IDCardData(188 + i))
+                GrantDept(i) = IDCardData(188 + i)
             Next
             For i = 0 To 19
-                UserLifeBegin(i) = CByte(IDCardData(220 + i))
+                UserLifeBegin(i) = IDCardData(220 + i)
             Next
-            For a = 0 To 19
-                UserLifeEnd(a) = CByte(IDCardData(240 + a))
+            For i = 0 To 19
+                UserLifeEnd(i) = IDCardData(240 + i)
             Next
             ' The bytes are decoded with the system ANSI code page before the NUL padding is
             ' removed.
@@ -126,24 +123,23 @@ ErrHandler:
             TextTemp = Replace(TextTemp, Chr(0), "", 1, -1, vbBinaryCompare)
             ' Only the first character is used. 1 maps to 男, 2 maps to 女, and anything else is
             ' kept as read.
-            If Len((TextTemp)) > 0 Then TextTemp = Mid((TextTemp), 1, 1)
-            If (TextTemp) = "1" Then
+            If Len(TextTemp) > 0 Then TextTemp = Mid(TextTemp, 1, 1)
+            If TextTemp = "1" Then
                 mainManID_strSex = "男"
-            ElseIf (TextTemp) = "2" Then
+            ElseIf TextTemp = "2" Then
                 mainManID_strSex = "女"
             Else
-                mainManID_strSex = (TextTemp)
+                mainManID_strSex = TextTemp
             End If
             TextTemp = System.Text.Encoding.Default.GetString(Nation)
             TextTemp = Trim(Replace(TextTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             mainManID_strNation = Trim(TextTemp)
-            TextTemp = Trim(mainManID_strNation)
             TextTemp = System.Text.Encoding.Default.GetString(BornDay)
             TextTemp = Trim(Replace(TextTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             ' An eight-digit date such as "20100105" becomes "2010-01-05". Birth and start dates
             ' shorter than that become 1900-01-01.
-            If Len((TextTemp)) > 7 Then
-                TextTemp = Mid((TextTemp), 1, 4) + "-" + Mid((TextTemp), 5, 2) + "-" + Mid((TextTemp), 7, 2)
+            If Len(TextTemp) > 7 Then
+                TextTemp = Mid(TextTemp, 1, 4) + "-" + Mid(TextTemp, 5, 2) + "-" + Mid(TextTemp, 7, 2)
             Else
                 TextTemp = "1900-01-01"
             End If
@@ -159,20 +155,20 @@ ErrHandler:
             mainManID_strIDRuler = Trim(TextTemp)
             TextTemp = System.Text.Encoding.Default.GetString(UserLifeBegin)
             TextTemp = Trim(Replace(TextTemp, Chr(0), "", 1, -1, vbBinaryCompare))
-            If Len((TextTemp)) > 7 Then
-                TextTemp = Mid((TextTemp), 1, 4) + "-" + Mid((TextTemp), 5, 2) + "-" + Mid((TextTemp), 7, 2)
+            If Len(TextTemp) > 7 Then
+                TextTemp = Mid(TextTemp, 1, 4) + "-" + Mid(TextTemp, 5, 2) + "-" + Mid(TextTemp, 7, 2)
             Else
                 TextTemp = "1900-01-01"
             End If
-            mainManID_strStart = (TextTemp)
+            mainManID_strStart = TextTemp
             TextTemp = System.Text.Encoding.Default.GetString(UserLifeEnd)
             TextTemp = Trim(Replace(TextTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             ' The end date has no fallback, so short values are stored as read.
-            If Len((TextTemp)) > 7 Then
-                TextTemp = Mid((TextTemp), 1, 4) + "-" + Mid((TextTemp), 5, 2) + "-" + Mid((TextTemp), 7, 2)
+            If Len(TextTemp) > 7 Then
+                TextTemp = Mid(TextTemp, 1, 4) + "-" + Mid(TextTemp, 5, 2) + "-" + Mid(TextTemp, 7, 2)
             End If
             mainManID_strEnd = Trim(TextTemp)
-            strRet = True
+            blnRet = True
             ' The photo is loaded 100 ms after the read, from the same path value passed to
             ' GetPersonMsgW.
             If main_blnReadPhoto = True Then
@@ -181,12 +177,12 @@ ErrHandler:
             End If
 
         End If
-        Return strRet
-' An error after strRet = True still returns True, with the text fields already overwritten.
+        Return blnRet
+' An error after blnRet = True still returns True, with the text fields already overwritten.
 ErrHandler:
         MsgBox(Err.Description, MsgBoxStyle.Exclamation, "错误")
         Err.Clear()
-        Return strRet
+        Return blnRet
     End Function
 
 
