@@ -17,16 +17,16 @@ Module mdlReaderJL
     '================================================
     Public Function MySub_OpenDevice_JL() As String
         On Error GoTo ErrHandler
-        Dim h As Short
+        Dim shtPortID As Short
         Dim strErr As String = ""
-        Dim blnRet As Short
+        Dim sRet As Short
         ' CShort throws on a port number above 32767, and the handler then returns that error text
         ' instead of "1".
-        h = CShort(main_intDivePortID)
-        blnRet = InitComm(h)
+        shtPortID = CShort(main_intDivePortID)
+        sRet = InitComm(shtPortID)
         ' Callers get "1" on success and an empty string when the SDK refuses. Error text comes
         ' back only when an exception occurred.
-        If blnRet = 1 Then
+        If sRet = 1 Then
             Return "1"
         Else
             Return strErr
@@ -42,9 +42,9 @@ ErrHandler:
     Public Function MySub_CloseDevice_JL() As Boolean
         On Error GoTo ErrHandler
         Dim blnRet As Boolean = False
-        Dim h1 As Short
-        h1 = CloseComm()
-        If h1 = 1 Then
+        Dim sRet As Short
+        sRet = CloseComm()
+        If sRet = 1 Then
             Return True
         Else
             Return blnRet
@@ -71,14 +71,14 @@ ErrHandler:
         Dim strCode As Byte() = New Byte(20) {}
         Dim strAddress As Byte() = New Byte(72) {}
         Dim strAgency As Byte() = New Byte(32) {}
-        Dim c1 As Byte() = New Byte(20) {}
-        Dim c2 As Byte() = New Byte(20) {}
+        Dim strStartDate As Byte() = New Byte(20) {}
+        Dim strEndDate As Byte() = New Byte(20) {}
         Dim strImgPath As String
         sRet = Authenticate()
         System.Threading.Thread.Sleep(30)
         ' Passing element 0 ByRef hands the DLL the start of each buffer. Only this call's result
         ' decides whether the fields are filled.
-        sRet = ReadBaseInfos(strName(0), strGender(0), strFolk(0), strBirthDay(0), strCode(0), strAddress(0), strAgency(0), c1(0), c2(0))
+        sRet = ReadBaseInfos(strName(0), strGender(0), strFolk(0), strBirthDay(0), strCode(0), strAddress(0), strAgency(0), strStartDate(0), strEndDate(0))
         If sRet = 1 Then
             ' The bytes are decoded with the system ANSI code page, and the NUL padding is
             ' stripped after decoding.
@@ -99,7 +99,6 @@ ErrHandler:
             strTemp = System.Text.Encoding.Default.GetString(strFolk)
             strTemp = Trim(Replace(strTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             mainManID_strNation = Trim(strTemp)
-            strTemp = Trim(mainManID_strNation)
             strTemp = System.Text.Encoding.Default.GetString(strBirthDay)
             strTemp = Trim(Replace(strTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             ' An eight-digit date such as "19850312" becomes "1985-03-12". Anything shorter falls
@@ -119,7 +118,7 @@ ErrHandler:
             strTemp = System.Text.Encoding.Default.GetString(strAgency)
             strTemp = Trim(Replace(strTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             mainManID_strIDRuler = Trim(strTemp)
-            strTemp = System.Text.Encoding.Default.GetString(c1)
+            strTemp = System.Text.Encoding.Default.GetString(strStartDate)
             strTemp = Trim(Replace(strTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             If Len(strTemp) > 7 Then
                 strTemp = Mid(strTemp, 1, 4) + "-" + Mid(strTemp, 5, 2) + "-" + Mid(strTemp, 7, 2)
@@ -127,7 +126,7 @@ ErrHandler:
                 strTemp = "1900-01-01"
             End If
             mainManID_strStart = strTemp
-            strTemp = System.Text.Encoding.Default.GetString(c2)
+            strTemp = System.Text.Encoding.Default.GetString(strEndDate)
             strTemp = Trim(Replace(strTemp, Chr(0), "", 1, -1, vbBinaryCompare))
             ' The end date has no fallback. Short values are stored as read and are not
             ' hyphenated.
