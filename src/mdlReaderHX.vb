@@ -69,7 +69,6 @@ L0:
         MySub_ReadManID_HX = False
 
         Dim intFileID As Integer
-        On Error GoTo L0
 
         Dim intPortID As Integer = mdlPublic.main_intDivePortID
 
@@ -80,8 +79,8 @@ L0:
         Dim intRet As Short
         Dim sText As String
         Dim CHMsgTmp(256) As Byte
-        Dim sngCHMsg As Integer
-        Dim sngPHMsg As Integer
+        Dim intCHMsgLen As Integer
+        Dim intPHMsgLen As Integer
         Dim PHMsgTmp(1024) As Byte
         Dim Utf8Data() As Byte
         Dim sText1 As String = ""
@@ -99,7 +98,7 @@ L0:
         '读取身份证文字信息及图片信息
 
         '读取所有信息
-        intRet = SDT_ReadBaseMsg(CType(intPortID, Short), CHMsgTmp(0), sngCHMsg, PHMsgTmp(0), sngPHMsg, 1)
+        intRet = SDT_ReadBaseMsg(CType(intPortID, Short), CHMsgTmp(0), intCHMsgLen, PHMsgTmp(0), intPHMsgLen, 1)
         ' On failure the port is closed before returning False, so the caller must open the device
         ' again before the next read.
         If intRet <> &H90 Then
@@ -122,7 +121,7 @@ L0:
         sFileName = main_strAppPath & "Picture.wlt"
         intFileID = FreeFile()
         FileOpen(intFileID, sFileName, OpenMode.Binary, OpenAccess.Write)
-        ' The whole 1025-byte PHMsgTmp buffer is written, not just sngPHMsg bytes. GetBmp later
+        ' The whole 1025-byte PHMsgTmp buffer is written, not just intPHMsgLen bytes. GetBmp later
         ' reads this file.
         FilePut(intFileID, PHMsgTmp, -1, False)
         FileClose(intFileID)
@@ -132,7 +131,7 @@ L0:
 
         '姓名
         CopyMemory(Utf8Data(0), CHMsgTmp(0), 30)
-        mainManID_strName = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        mainManID_strName = System.Text.Encoding.Unicode.GetString(Utf8Data)
         mainManID_strName = mainManID_strName.Replace("�", "")
         mainManID_strName = mainManID_strName.Replace(Chr(0), "")
         p = 30
@@ -157,7 +156,7 @@ L0:
         '生日
         ReDim Utf8Data(16)
         CopyMemory(Utf8Data(0), CHMsgTmp(p), 16)
-        sText1 = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        sText1 = System.Text.Encoding.Unicode.GetString(Utf8Data)
         ' Bytes 36 to 51 hold eight characters YYYYMMDD, e.g. "19800115" becomes 1980-01-15. A
         ' value CDate rejects sends control to L0 and the read fails.
         mainManID_datBorth = CDate(Mid(sText1, 1, 4) & "-" & Mid(sText1, 5, 2) & "-" & Mid(sText1, 7, 2))
@@ -165,14 +164,14 @@ L0:
         '地址
         ReDim Utf8Data(70)
         CopyMemory(Utf8Data(0), CHMsgTmp(p), 70)
-        mainManID_strAddress = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        mainManID_strAddress = System.Text.Encoding.Unicode.GetString(Utf8Data)
         mainManID_strAddress = mainManID_strAddress.Replace("�", "")
         mainManID_strAddress = mainManID_strAddress.Replace(Chr(0), "")
         p = 122
         '身份证号码
         ReDim Utf8Data(36)
         CopyMemory(Utf8Data(0), CHMsgTmp(p), 36)
-        sText = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        sText = System.Text.Encoding.Unicode.GetString(Utf8Data)
         If Len(Trim(sText)) > 0 AndAlso Asc(Mid(sText, 1, 1)) < 0 Then   '这里用1，是因为测试时返回的身份证号码始终是 番号开头的字符串
             sText = Trim(System.Text.Encoding.Unicode.GetString(Utf8Data))
         End If
@@ -183,14 +182,14 @@ L0:
         '发证机关
         ReDim Utf8Data(30)
         CopyMemory(Utf8Data(0), CHMsgTmp(p), 30)
-        mainManID_strIDRuler = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        mainManID_strIDRuler = System.Text.Encoding.Unicode.GetString(Utf8Data)
         mainManID_strIDRuler = mainManID_strIDRuler.Replace("�", "")
         mainManID_strIDRuler = mainManID_strIDRuler.Replace(Chr(0), "")
         p = 188
         '有效期限
         ReDim Utf8Data(32)
         CopyMemory(Utf8Data(0), CHMsgTmp(p), 32)
-        sText1 = StrConv(System.Text.Encoding.Unicode.GetString(Utf8Data), VbStrConv.None)
+        sText1 = System.Text.Encoding.Unicode.GetString(Utf8Data)
         sText1 = sText1.Replace("�", "")
         sText1 = sText1.Replace(Chr(0), "")
         sText1 = FilterStr(sText1)      '有效期限的内容是 20080101--20120101 中间使用-隔开 
@@ -368,7 +367,7 @@ L0:
         FilterStr = ""
         shtLen = CType(Len(str_Src), Short)
         For i = 1 To shtLen
-            shtAscX = CType(Asc((Mid(str_Src, i, 1))), Short)
+            shtAscX = CType(Asc(Mid(str_Src, i, 1)), Short)
             If shtAscX = &H9 Or shtAscX = &HD Or shtAscX = &HA Or shtAscX = &H20 Or shtAscX = &H0 Or shtAscX = -24159 Then
 
             Else
